@@ -61,6 +61,11 @@ Public Class BackGroundTask_Plugin
     Protected Overridable Function Do_Init(rdoRegister As ResponseDataObject) As Integer
         Return 0
     End Function
+    ''' <summary>
+    ''' One step of the plugin's background work, which the BackGroundTask_Manager runs.
+    ''' </summary>
+    Public Overridable Sub Do_Work()
+    End Sub
     Protected Overridable Sub int_Dispose(ByVal disposedValue As Boolean)
 
     End Sub

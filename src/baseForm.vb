@@ -1,0 +1,3 @@
+Public Class baseForm
+    Inherits Form
+End Class
