@@ -63,10 +63,12 @@ Public Class ServerTests
         lynx.Do_Work()
         Assert.Equal({"a.lif", "b.jpg"}, Directory.GetFiles(Store).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.Equal("data of a.lif", File.ReadAllText(Path.Combine(Store, "a.lif")))
-        Assert.True(File.GetLastWriteTimeUtc(Path.Combine(Store, "a.lif")) < File.GetLastWriteTimeUtc(Path.Combine(Store, "b.jpg")))
-        File.Delete(Path.Combine(Store, "a.lif"))
+        ' Sent newest first, the step would leave the older date behind and send b.jpg again.
+        For Each f In Directory.GetFiles(Store)
+            File.Delete(f)
+        Next
         lynx.Do_Work()
-        Assert.False(File.Exists(Path.Combine(Store, "a.lif")))
+        Assert.Empty(Directory.GetFiles(Store))
     End Sub
 
     <Fact>
