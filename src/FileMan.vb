@@ -19,10 +19,10 @@ Public Class FileMan
             Dim directoryInfo As DirectoryInfo = New DirectoryInfo(localPath)
 
             If directoryInfo IsNot Nothing Then
-                ' Both tests are substring matches: f.Extension must occur within fileType (".csv"
-                ' inside ".csv;.txt"), and a name is skipped if it occurs anywhere in
-                ' ExcludedFiles.
-                fileList = directoryInfo.GetFileSystemInfos("*.*").Where(Function(f) (fileType.Contains(f.Extension) And (f.Attributes And FileAttributes.Directory) <> FileAttributes.Directory And (f.LastWriteTime > lastProcessedFileDateTime) And (Not ExcludedFiles.Contains(f.Name)))).OrderBy(Function(f) f.LastWriteTime).ToList
+                ' Both tests are substring matches: f.Extension must be non-empty and occur within
+                ' fileType (".csv" inside ".csv;.txt"), and a name is skipped if it occurs anywhere
+                ' in ExcludedFiles.
+                fileList = directoryInfo.GetFileSystemInfos("*.*").Where(Function(f) (f.Extension <> "" And fileType.Contains(f.Extension) And (f.Attributes And FileAttributes.Directory) <> FileAttributes.Directory And (f.LastWriteTime > lastProcessedFileDateTime) And (Not ExcludedFiles.Contains(f.Name)))).OrderBy(Function(f) f.LastWriteTime).ToList
                 If fileList Is Nothing Then fileList = New List(Of FileSystemInfo)
             End If
 

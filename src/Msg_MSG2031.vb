@@ -29,7 +29,7 @@ Public Class Msg_MSG2031
             If pos >= 0 Then
                 ' buffer keeps the byte 27 itself as its first byte.
                 buffer = unencrypdata.Skip(pos).ToArray
-                Ip_Port = Encoding.ASCII.GetString(unencrypdata.Take(pos - 1).ToArray)
+                Ip_Port = Encoding.ASCII.GetString(unencrypdata.Take(pos).ToArray)
                 Dim ar() As String = Ip_Port.Split(";"c)
                 ' Needs exactly two ';'. The first field is ignored. A bad port throws after
                 ' Target_IP is set.

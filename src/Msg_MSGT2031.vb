@@ -27,7 +27,7 @@ Public Class Msg_MSGT2031
             If pos >= 0 Then
                 ' The byte 27 stays as the first byte of buffer.
                 buffer = unencrypdata.Skip(pos).ToArray
-                Ip_Port = Encoding.ASCII.GetString(unencrypdata.Take(pos - 1).ToArray)
+                Ip_Port = Encoding.ASCII.GetString(unencrypdata.Take(pos).ToArray)
                 Dim ar() As String = Ip_Port.Split(";"c)
                 ' Other field counts are ignored silently. If Integer.Parse fails, Target_IP is
                 ' already set and Target_Port stays 0.

@@ -37,6 +37,7 @@ Public Class frmLayer1
                     End If
                     gr.DrawString(p_text, drawfont, drawbrush, p_r, drawformat)
                 End If
+                gr.Dispose()
 
             Catch ex As Exception
 

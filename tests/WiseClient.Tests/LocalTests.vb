@@ -11,7 +11,7 @@ Public Class LocalTests
 
     <Fact>
     Sub Decoders_TakeAddressPortAndPayload()
-        Dim raw = RawBuffer(Encoding.ASCII.GetBytes("2031;127.0.0.1;9100;").Concat({27, 1, 2}.Select(Function(b) CByte(b))).ToArray)
+        Dim raw = RawBuffer(Encoding.ASCII.GetBytes("2031;127.0.0.1;9100").Concat({27, 1, 2}.Select(Function(b) CByte(b))).ToArray)
         Dim m1 As New Msg_MSG2031("peer", raw)
         Dim m2 As New Msg_MSGT2031("peer", raw)
         For Each m In New Object() {m1, m2}
