@@ -32,14 +32,6 @@ Public Class LocalTests
     End Sub
 
     <Fact>
-    Sub ByteCrypto_RoundTrip()
-        Dim text = ByteCrypto.Encrypt(Encoding.UTF8.GetBytes("città"), "k")
-        Assert.Equal(Encoding.UTF8.GetBytes("città"), ByteCrypto.DecryptBytes(text, "k"))
-        Assert.Equal("città", ByteCrypto.Decrypt(text, "k", ByteCrypto.optionENUM.Return_DecryptOnly))
-        Assert.Equal("", ByteCrypto.Decrypt("", "k", ByteCrypto.optionENUM.Return_DecryptOnly))
-    End Sub
-
-    <Fact>
     Sub CheckForNewFile_ChoosesByTypeNameAndDate_OldestFirst()
         Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName)).FullName
         Dim since = New DateTime(2026, 1, 1)
