@@ -1,6 +1,5 @@
 Imports System.IO
 Imports WiseClient.LibDgt
-Imports System.IO.FileSystemWatcher
 
 Public Class BackGroundFileWatcher_Lynx_Plugin
     Inherits BackGroundFileWatcher_Plugin
@@ -13,7 +12,7 @@ Public Class BackGroundFileWatcher_Lynx_Plugin
     ''' Nothing here is DateTime.MinValue, so any date the server sends counts as newer on the first
     ''' request.
     ''' </summary>
-    Private LastWriteDate_LinkEvt As DateTime = Nothing
+    Private LastWriteDate_LynxEvt As DateTime = Nothing
 
     Public Sub New(p_PluginId As String,
                    p_WS_Client As WsClient,
@@ -60,7 +59,7 @@ Public Class BackGroundFileWatcher_Lynx_Plugin
         req.Token = Token
 
         req.Name = "lynx.evt"
-        req.setDataDate(LastWriteDate_LinkEvt)
+        req.setDataDate(LastWriteDate_LynxEvt)
         req.data = ""
         req.Plugin_Id = plugin_Id
         Dim Resp As New ResponseDataObject
@@ -77,7 +76,7 @@ Public Class BackGroundFileWatcher_Lynx_Plugin
                         Dim LastFileDate As New DateTime(CType(Resp.Message.Substring(0, 4), Integer), CType(Resp.Message.Substring(4, 2), Integer), CType(Resp.Message.Substring(6, 2), Integer), CType(Resp.Message.Substring(8, 2), Integer), CType(Resp.Message.Substring(10, 2), Integer), CType(Resp.Message.Substring(12, 2), Integer), CType(Resp.Message.Substring(14, 3), Integer), DateTimeKind.Local)
                         ' The stored date advances only after the write succeeds, so a failed
                         ' write is retried next call.
-                        If LastFileDate > LastWriteDate_LinkEvt Then
+                        If LastFileDate > LastWriteDate_LynxEvt Then
 
                             Dim arByte = ByteCrypto.DecryptBytes(Resp.data, "ENCRYPTION_KEY_PLACEHOLDER")
                             If local_filepath.EndsWith("\") Or local_filepath.EndsWith("/") Then
@@ -85,7 +84,7 @@ Public Class BackGroundFileWatcher_Lynx_Plugin
                             Else
                                 File.WriteAllBytes(local_filepath & "/" & req.Name, arByte)
                             End If
-                            LastWriteDate_LinkEvt = LastFileDate
+                            LastWriteDate_LynxEvt = LastFileDate
                         End If
                     End If
                 Else
