@@ -21,15 +21,15 @@ Public Class Msg_MSG2031
     Private Sub decodemsg(bff As String)
         Try
 
-            Dim unencrypdata As Byte() = ByteCrypto.DecryptBytes(bff, "ENCRYPTION_KEY_PLACEHOLDER")
+            Dim decryptedData As Byte() = ByteCrypto.DecryptBytes(bff, "ENCRYPTION_KEY_PLACEHOLDER")
             Dim Ip_Port As String
             ' If no byte 27 is found, Target_IP stays empty, Target_Port stays 0 and buffer stays
             ' Nothing.
-            Dim pos As Integer = ricercaLineare(unencrypdata, 27)
+            Dim pos As Integer = ricercaLineare(decryptedData, 27)
             If pos >= 0 Then
                 ' buffer keeps the byte 27 itself as its first byte.
-                buffer = unencrypdata.Skip(pos).ToArray
-                Ip_Port = Encoding.ASCII.GetString(unencrypdata.Take(pos).ToArray)
+                buffer = decryptedData.Skip(pos).ToArray
+                Ip_Port = Encoding.ASCII.GetString(decryptedData.Take(pos).ToArray)
                 Dim ar() As String = Ip_Port.Split(";"c)
                 ' Needs exactly two ';'. The first field is ignored. A bad port throws after
                 ' Target_IP is set.

@@ -20,14 +20,14 @@ Public Class Msg_MSGT2031
     End Sub
     Private Sub decodeMsg(bff As String)
         Try
-            Dim unencrypdata As Byte() = ByteCrypto.DecryptBytes(bff, "ENCRYPTION_KEY_PLACEHOLDER")
+            Dim decryptedData As Byte() = ByteCrypto.DecryptBytes(bff, "ENCRYPTION_KEY_PLACEHOLDER")
             Dim Ip_Port As String
             ' A negative pos leaves Target_IP empty, Target_Port 0 and buffer Nothing.
-            Dim pos As Integer = ricercaLineare(unencrypdata, 27)
+            Dim pos As Integer = ricercaLineare(decryptedData, 27)
             If pos >= 0 Then
                 ' The byte 27 stays as the first byte of buffer.
-                buffer = unencrypdata.Skip(pos).ToArray
-                Ip_Port = Encoding.ASCII.GetString(unencrypdata.Take(pos).ToArray)
+                buffer = decryptedData.Skip(pos).ToArray
+                Ip_Port = Encoding.ASCII.GetString(decryptedData.Take(pos).ToArray)
                 Dim ar() As String = Ip_Port.Split(";"c)
                 ' Other field counts are ignored silently. If Integer.Parse fails, Target_IP is
                 ' already set and Target_Port stays 0.
