@@ -57,16 +57,16 @@ Public Class WsClient
     End Function
 
     Public Function postMessage(target As String, encodedContent As StringContent) As HttpResponseMessage
-        Dim p_HttpClient As HttpClient = New HttpClient()
+        Dim httpClient As HttpClient = New HttpClient()
         Dim result As HttpResponseMessage = New HttpResponseMessage()
 
         Try
             ' Without a trailing slash, relative resolution replaces the base's last segment
             ' instead of appending WiseClient/.
-            p_HttpClient.BaseAddress = New Uri(SiteUrlAddress)
-            p_HttpClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
+            httpClient.BaseAddress = New Uri(SiteUrlAddress)
+            httpClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
 
-            Dim postTask As Task(Of HttpResponseMessage) = p_HttpClient.PostAsync(BaseClientUrl + target, encodedContent)
+            Dim postTask As Task(Of HttpResponseMessage) = httpClient.PostAsync(BaseClientUrl + target, encodedContent)
             ' Wait rethrows failures wrapped in AggregateException, so the caught message is
             ' the wrapper's.
             postTask.Wait()
@@ -79,7 +79,7 @@ Public Class WsClient
             result.ReasonPhrase = ex.Message
         End Try
 
-        p_HttpClient.Dispose()
+        httpClient.Dispose()
         Return result
     End Function
 
@@ -89,8 +89,7 @@ Public Class WsClient
         Dim result As HttpResponseMessage = postMessage(target, encodedContent)
 
         If result.IsSuccessStatusCode Then
-            Dim t As Task(Of String) = result.Content.ReadAsStringAsync()
-            Dim resultString As String = t.Result
+            Dim resultString As String = result.Content.ReadAsStringAsync().Result
             p_Ret = JsonConvert.DeserializeObject(resultString, p_Ret.GetType)
             ' With isDataDecrypt False, data is returned as received.
             If isDataDecrypt Then p_Ret.data = ByteCrypto.Decrypt(p_Ret.data, "YOUR_DATA_KEY", ByteCrypto.optionENUM.Return_DecryptOnly)
